@@ -42,6 +42,8 @@ namespace WOClient
 
 		public __clsWOPlugin_PluginCallbackChangeEventHandler m_PluginCallbackChangeDelegate;
 
+		public __clsWOPlugin_ShowConfigurationEventHandler m_ShowConfigurationDelegate;
+
 		/// <summary>
 		/// Connection cookie for this sink's advise; it stays 0 until the connection is made, and
 		/// the same value is needed to unadvise later.
@@ -192,6 +194,14 @@ namespace WOClient
 			}
 		}
 
+		public void ShowConfiguration(ref string pluginName)
+		{
+			if (this.m_ShowConfigurationDelegate != null)
+			{
+				this.m_ShowConfigurationDelegate(ref pluginName);
+			}
+		}
+
 		/// <summary>
 		/// Internal so only this assembly can create sinks. Every handler starts null and the
 		/// cookie starts at 0, meaning not yet advised.
@@ -215,6 +225,7 @@ namespace WOClient
 			this.m_PluginSearchResultDelegate = null;
 			this.m_PluginErrorDelegate = null;
 			this.m_PluginCallbackChangeDelegate = null;
+			this.m_ShowConfigurationDelegate = null;
 		}
 	}
 }

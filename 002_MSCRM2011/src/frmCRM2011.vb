@@ -14,6 +14,30 @@ Public Class frmCRM2011
         AddHandler Me.Load, AddressOf frmCRM4_Load
     End Sub
 
+    Private Sub frmCRM4_Load(ByVal sender As Object, ByVal e As EventArgs)
+        MyName = "MSCRM2011"
+        ChatContacts = New Hashtable
+        CallContacts = New Hashtable
+        MSD = New MSD2011
+        chkNoContact.Checked = MSD.Settings.ContactAreaOff
+        chkCreateTicket.Checked = MSD.Settings.ChatCreatesIncident
+
+        WOFactory = CreateObject("WOClient.clsPluginFactory")
+        WOP = WOFactory.GetPlugin(MyName)
+        AddHandler WOP.Disconnected, AddressOf WOP_Disconnected
+        AddHandler WOP.ContactFromWhosOn, AddressOf WOP_ContactFromWhosOn
+        AddHandler WOP.UpdateContactClicked, AddressOf WOP_UpdateContactClicked
+        AddHandler WOP.SearchContactClicked, AddressOf WOP_SearchContactClicked
+        AddHandler WOP.UpdatePluginSettings, AddressOf WOP_UpdatePluginSettings
+        AddHandler WOP.ChatChange, AddressOf WOP_ChatChange
+        AddHandler WOP.CallbackChange, AddressOf WOP_CallbackChange
+        AddHandler WOP.RequestOpenRecord, AddressOf WOP_RequestOpenRecord
+        AddHandler WOP.ShowConfiguration, AddressOf WOPlugin_ShowConfiguration
+
+        ' The window stays hidden until the chat client asks for the configuration.
+        Timer1.Start()
+    End Sub
+
     Private Sub WOP_CallbackChange(ByRef VisitorContact As WOClient.tpVisitorContact, ByRef CallbackSession As WOClient.tpCallback)
         ' Case records are not tracked, so no entry waits for a contact return for them.
         If VisitorContact.CRMType.ToLower = "case" Then
@@ -184,10 +208,10 @@ Public Class frmCRM2011
         ' Only the disabled state is pushed to WhosOn here; unticking the box sends nothing.
         If MSD.Settings.ContactAreaOff Then WOP.PluginConfigurationChange(MyName, "@CRMNOCONTACTS")
 
-        ' Hiding through Visible, taskbar and opacity reverses what ShowForm sets, so the form can
-        ' be reshown later.
+        ' Hiding through Visible and opacity reverses what ShowForm sets, so the form can be reshown
+        ' later. The taskbar setting is left alone: under Mono, changing it on a hidden form keeps
+        ' the next Show from showing it.
         Me.Visible = False
-        Me.ShowInTaskbar = False
         Me.Opacity = 0
         MSD.Settings.SaveAppSettings()
     End Sub

@@ -14,8 +14,8 @@ Public Class frmSearchOptions
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
-        ' The shared mappings are cleared first so that types removed here are gone after OK.
-        frmCRM2011.GetSettings.GetSearchMappings.Clear()
+        ' The shared types and mappings are cleared first so that types removed here are gone after OK.
+        frmCRM2011.GetSettings.Clear()
         Dim Key As String
         For Each Key In LocalSettings.Keys
             ' Every value in LocalSettings must be a SearchMapping, or this cast throws.
