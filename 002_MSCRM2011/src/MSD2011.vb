@@ -153,7 +153,7 @@ Public Class MSD2011
             Next
         End If
         Contact.CRMType = "lead"
-        Contact.CRMID = Send("Create", <o:Create><%= Entity("lead", Guid.Empty.ToString, Details("lead", Contact)) %></o:Create>).Value
+        Contact.CRMID = Create("lead", Details("lead", Contact))
         Return Contact
     End Function
 
@@ -172,9 +172,10 @@ Public Class MSD2011
         Return (From Item In Values Where Len(Item.Value) > 0).ToDictionary(Function(Item) Item.Key, Function(Item) Text(Item.Value))
     End Function
 
-    Private Sub Create(ByVal EntityType As String, ByVal Fields As Dictionary(Of String, XElement))
-        Send("Create", <o:Create><%= Entity(EntityType, Guid.Empty.ToString, Fields) %></o:Create>)
-    End Sub
+    ''' <summary>Creates a record and returns its id.</summary>
+    Private Function Create(ByVal EntityType As String, ByVal Fields As Dictionary(Of String, XElement)) As String
+        Return Send("Create", <o:Create><%= Entity(EntityType, Guid.Empty.ToString, Fields) %></o:Create>).Value
+    End Function
 
     Private Function Fetch(ByVal FetchXML As String) As IEnumerable(Of XElement)
         Return Send("RetrieveMultiple", <o:RetrieveMultiple>

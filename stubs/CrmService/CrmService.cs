@@ -117,14 +117,15 @@ namespace CrmService
 					XElement changed = operation.Element(O + "entity");
 					string type = (string)changed.Element(A + "LogicalName");
 					Guid key = Guid.Parse((string)changed.Element(A + "Id"));
+					Dictionary<string, XElement> fields = Attributes(changed);
 					Dictionary<Guid, Dictionary<string, XElement>> records;
 					lock (Records)
 					{
 						if (!Records.TryGetValue(type, out records) || !records.ContainsKey(key))
 							throw new Exception(type + " With Id = " + key + " Does Not Exist");
-						foreach (var field in Attributes(changed)) records[key][field.Key] = field.Value;
+						foreach (var field in fields) records[key][field.Key] = field.Value;
 					}
-					Log("Update", type, key, Attributes(changed));
+					Log("Update", type, key, fields);
 					return new XElement(O + "UpdateResponse");
 				default:
 					throw new Exception("Operation not supported: " + operation.Name.LocalName);
