@@ -25,7 +25,7 @@ Public Class AppSettings
     End Sub
 
     Sub AddMapping(ByVal S As SearchMapping)
-        If Not SearchTypes.Contains(S.EntityType.ToLower) Then SearchTypes.Add(S.EntityType)
+        If Not SearchTypes.Contains(S.EntityType.ToLower) Then SearchTypes.Add(S.EntityType.ToLower)
         If SearchMappings.ContainsKey(S.EntityType.ToLower) Then
             SearchMappings(S.EntityType.ToLower) = S
         Else

@@ -44,9 +44,8 @@ Public Class frmCRM2011
             Exit Sub
         End If
 
-        ' Hashtable.Add throws if this type|id key is already waiting, so a second callback for
-        ' the same record before its contact returns raises an error.
-        CallContacts.Add((VisitorContact.CRMType & "|" & VisitorContact.CRMID), CallbackSession)
+        ' A second callback for the same record before its contact returns replaces the waiting one.
+        CallContacts((VisitorContact.CRMType & "|" & VisitorContact.CRMID)) = CallbackSession
     End Sub
 
     Public Function GetSettings() As AppSettings
@@ -117,7 +116,7 @@ Public Class frmCRM2011
             Try
                 Dim Settings() As String
                 ' Data must hold at least two "|"-separated fields; with fewer, indexing throws
-                ' and the empty Catch skips login and the list updates below.
+                ' and the Catch reports the error instead of logging in.
                 Settings = Data.Split("|"c)
                 MainURL = URL & "/main.aspx?etc={type}&id={{crmid}}&pagetype=entityrecord"
                 MSD.Login(User, Password, URL, Settings(0), Settings(1))
@@ -127,6 +126,7 @@ Public Class frmCRM2011
                 If MSD.Settings.SearchTypeList.Count > 0 Then WOP.PluginConfigurationChange(MyName, "@SEARCHLISTTYPES:" & Join(MSD.Settings.SearchTypeList.ToArray, ","))
                 If MSD.Settings.ContactAreaOff Then WOP.PluginConfigurationChange(MyName, "@CRMNOCONTACTS")
             Catch ex As Exception
+                WOP.NotifyPluginError(MyName, WOClient.PluginError.LoginFailed, ex.Message)
             End Try
         End If
     End Sub

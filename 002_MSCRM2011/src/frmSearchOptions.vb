@@ -60,7 +60,7 @@ Public Class frmSearchOptions
                 txtSearch.Text = Join(mapping.SearchFields.ToArray, ",")
                 txtFetchXML.Text = mapping.FetchXML
                 If Len(mapping.FetchXML) > 0 Then
-                    tabFetchXML.Select()
+                    TabControl1.SelectedTab = tabFetchXML
                 End If
 
 
@@ -70,11 +70,16 @@ Public Class frmSearchOptions
                 txtFields.Enabled = True
                 txtHeadings.Enabled = True
                 txtSearch.Enabled = True
+                txtFetchXML.Enabled = True
+                txtFieldToUpdate.Enabled = True
                 btnStoreFields.Enabled = True
                 Exit Sub
             Else
                 ' These defaults are only shown and are not stored until Save Columns is pressed.
-                ' Types not listed match no case and keep the previous item's text.
+                ' Types not listed match no case and keep the previous item's column text; the
+                ' FetchXML and field to update start empty.
+                txtFetchXML.Text = ""
+                txtFieldToUpdate.Text = ""
                 Dim selected As String = ListOptions.SelectedItem.ToString.ToLower
                 Select Case selected
                     Case "lead"
@@ -92,7 +97,7 @@ Public Class frmSearchOptions
                     Case "incident"
                         txtSearch.Text = "ticketnumber,title"
                         txtHeadings.Text = "Ticket Number,Title"
-                        txtFields.Text = ""
+                        txtFields.Text = "ticketnumber,title"
                 End Select
 
 

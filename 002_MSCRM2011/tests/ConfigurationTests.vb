@@ -41,7 +41,7 @@ Public Class ConfigurationTests
     <Fact>
     Public Sub SearchOptionsOkStoresTheMappingsAndSendsTheTypes()
         Window.GetSettings.AddMapping(New SearchMapping With {.EntityType = "incident", .ColumnFields = New List(Of String) From {"title"},
-            .ColumnHeaders = New List(Of String) From {"Title"}, .SearchFields = New List(Of String) From {"title"}})
+            .ColumnHeaders = New List(Of String) From {"Title"}, .FetchXML = "<fetch/>", .SaveToField = "title"})
         ShowConfiguration()
         Dim Mark As Integer = OnWindow(Sub()
                                            Window.btnSearch.PerformClick()
@@ -61,10 +61,11 @@ Public Class ConfigurationTests
         Dim Contact = CType(Window.GetSettings.GetSearchMappings("contact"), SearchMapping)
         Assert.Equal({"lastname", "emailaddress1", "address1_country", "address1_city"}, Contact.ColumnFields)
         Assert.Equal({"firstname", "lastname", "emailaddress1"}, Contact.SearchFields)
+        Assert.Equal("", Contact.FetchXML & Contact.SaveToField)
     End Sub
 
     <Fact>
-    Public Sub SearchMappingsSerialKeepsSixPartRecordsLeavesFourPartOnesEmptyAndRefusesARepeatedType()
+    Public Sub SearchMappingsKeepSixPartRecordsRefuseARepeatedTypeAndKeepOneLowerCaseTypeEach()
         Dim Settings As New AppSettings
         Settings.SearchMappingsSerial = "Account|name,city|Name,City|name|<fetch/>|parentid" & vbTab & "lead|lastname|Name|lastname" & vbTab
         Dim Account = CType(Settings.GetSearchMappings("account"), SearchMapping)
@@ -75,5 +76,10 @@ Public Class ConfigurationTests
         Assert.Equal("", Lead.FetchXML)
         Assert.Equal("", Lead.SaveToField)
         Assert.ThrowsAny(Of ArgumentException)(Sub() Settings.SearchMappingsSerial = "lead|a|A|a" & vbTab & "LEAD|b|B|b")
+
+        Settings.AddMapping(New SearchMapping With {.EntityType = "Lead"})
+        Settings.AddMapping(New SearchMapping With {.EntityType = "Lead"})
+        Settings.RemoveSearchType("Lead")
+        Assert.Empty(Settings.SearchTypeList)
     End Sub
 End Class

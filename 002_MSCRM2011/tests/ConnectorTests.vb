@@ -79,9 +79,10 @@ Public Class ConnectorTests
     Public Sub CallbackHoldsBackTheContactReturnForItsRecord()
         Dim Id As String = NewLead("contact;;;Cal Back;cal@back.test;;")
         Dim Mark As Integer = Send("callback;lead;" & Id)
+        Send("callback;lead;" & Id)
         Send("update;lead;" & Id & ";Cal Back;cal@back.test;;111")
         Send("update;lead;" & Id & ";Cal Back;cal@back.test;;222")
         WaitFor("phone=222;", Mark)
-        Assert.DoesNotContain(Printed.Skip(Mark), Function(Line) Line.Contains("phone=111;"))
+        Assert.DoesNotContain(Printed.Skip(Mark), Function(Line) Line.Contains("phone=111;") OrElse Line.StartsWith("Exception"))
     End Sub
 End Class
