@@ -26,12 +26,7 @@ namespace WOClient
 		{
 			lock (m_aEventSinkHelpers)
 			{
-				__clsWOPlugin_SinkHelper sink = m_aEventSinkHelpers.Find(holdsHandler);
-				if (sink != null)
-				{
-					int cookie = sink.m_dwCookie;
-					m_aEventSinkHelpers.RemoveAll(s => s.m_dwCookie == cookie);
-				}
+				m_aEventSinkHelpers.Remove(m_aEventSinkHelpers.Find(holdsHandler));
 			}
 		}
 
