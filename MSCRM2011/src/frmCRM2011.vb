@@ -11,10 +11,10 @@ Public Class frmCRM2011
 
     Public Sub New()
         InitializeComponent()
-        AddHandler Me.Load, AddressOf frmCRM4_Load
+        AddHandler Me.Load, AddressOf frmCRM2011_Load
     End Sub
 
-    Private Sub frmCRM4_Load(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub frmCRM2011_Load(ByVal sender As Object, ByVal e As EventArgs)
         MyName = "MSCRM2011"
         ChatContacts = New Hashtable
         CallContacts = New Hashtable
@@ -139,7 +139,7 @@ Public Class frmCRM2011
         End Try
     End Sub
 
-    Private Sub MSG_SettingsChange(ByVal Setting As String) Handles MSD.SettingsChange
+    Private Sub MSD_SettingsChange(ByVal Setting As String) Handles MSD.SettingsChange
         Try
             WOP.PluginConfigurationChange(MyName, Setting)
         Catch ex As Exception
@@ -152,11 +152,11 @@ Public Class frmCRM2011
     ''' consumed once and that contact is not sent back to WhosOn; any other contact is forwarded.
     ''' </summary>
     Private Sub MSD_ContactReturn(ByVal NewContact As WOClient.tpVisitorContact) Handles MSD.ContactReturn
-        Dim strCRMType As String = NewContact.CRMType & "|" & NewContact.CRMID
-        If ChatContacts.ContainsKey(strCRMType) Then
-            ChatContacts.Remove(strCRMType) 'Ignore - as it's been triggered by a chatter
-        ElseIf CallContacts.ContainsKey(strCRMType) Then
-            CallContacts.Remove(strCRMType)
+        Dim strCRMKey As String = NewContact.CRMType & "|" & NewContact.CRMID
+        If ChatContacts.ContainsKey(strCRMKey) Then
+            ChatContacts.Remove(strCRMKey) 'Ignore - as it's been triggered by a chatter
+        ElseIf CallContacts.ContainsKey(strCRMKey) Then
+            CallContacts.Remove(strCRMKey)
         Else
             WOP.ContactFromPlugin(NewContact)
         End If

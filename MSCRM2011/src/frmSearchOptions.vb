@@ -170,7 +170,7 @@ Public Class frmSearchOptions
         End If
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnReset.Click
+    Private Sub btnReset_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnReset.Click
         ' Only the list is cleared; mappings in LocalSettings stay, so OK still writes them.
         ListOptions.Items.Clear()
     End Sub
