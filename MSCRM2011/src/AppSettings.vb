@@ -121,7 +121,6 @@ Public Class AppSettings
     Public Function LoadAppSettings() As Boolean
         Dim ASettingsSerial As XmlSerializer = Nothing
         Dim ASettings As FileStream = Nothing
-        Dim local As Boolean = False
         Try
             ' Deserializing calls New() and then the public property setters. So
             ' Ans.GetSearchMappings holds what the SearchMappingsSerial setter rebuilt.

@@ -80,8 +80,7 @@ Public Class frmSearchOptions
                 ' FetchXML and field to update start empty.
                 txtFetchXML.Text = ""
                 txtFieldToUpdate.Text = ""
-                Dim selected As String = ListOptions.SelectedItem.ToString.ToLower
-                Select Case selected
+                Select Case ListOptions.SelectedItem.ToString.ToLower
                     Case "lead"
                         txtSearch.Text = "firstname,lastname,companyname,emailaddress1"
                         txtHeadings.Text = "Name,Company,Email,Country,City"
